@@ -23,7 +23,7 @@ Public Class frmCalcOuterWidth
                 FileOpen(filenumber, fileoutname, OpenMode.Output)
                 For i = 1 To fileNames
                     sum = getSumOfWidths(filename(i))
-                    PrintLine(filenumber, shortFilename(i) + Chr(9) + CRound(sum, 2))
+                    PrintLine(filenumber, shortFilename(i) + If(rdTab.Checked, Chr(9), ","c) + CRound(sum, 2))
                 Next
                 FileClose(filenumber)
                 ' The message is appended, so the reports from earlier runs stay visible.
@@ -154,13 +154,13 @@ getFileNames_Error:
         Return scanback
     End Function
     Public Function removePath(ByVal fullFilename As String, ByRef path As String) As String
-        ' Finds last "\" character and stores all characters before that character
-        ' in path. All after the \ is returned as filename.
+        ' Finds the last folder separator ("\" on Windows, "/" under Mono) and stores all characters
+        ' up to it in path. All after it is returned as filename.
         Dim fullFilenam As String
         Dim pos As Integer
         fullFilenam = fullFilename
         pos = Len(fullFilenam)
-        If scanback(fullFilenam, pos, "\"c) Then
+        If scanback(fullFilenam, pos, IO.Path.DirectorySeparatorChar) Then
             ' For "C:\d\x.pos" the last "\" is at position 5, so the result is "x.pos" and path is
             ' "C:\d\" with its trailing backslash.
             removePath = Mid(fullFilenam, pos + 1)
