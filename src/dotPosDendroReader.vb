@@ -956,11 +956,12 @@ errHand:
         Dim xFld As String
         Dim yFld As String
         xFld = scanto(txt, ixScan, ","c)
-        ' yFld starts after the comma; x and y are written only when both fields are numbers.
+        ' yFld starts after the comma; x and y are written only when both fields are numbers, and
+        ' are divided by mScale like the points in coords.
         yFld = Mid(txt, ixScan + 1)
         If isIntOrFloat(xFld) And isIntOrFloat(yFld) Then
-            x = CValSng(xFld)
-            y = CValSng(yFld)
+            x = CValSng(xFld) / mScale
+            y = CValSng(yFld) / mScale
             pickUpGapPoint = True
         End If
     End Function
