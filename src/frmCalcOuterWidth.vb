@@ -79,7 +79,7 @@ getFileNames_Error:
                         If InStr(fileName(i), ",") > 0 Then
                             cntComma += 1
                         End If
-                        If cntComma = 1 Then
+                        If cntComma = 1 And exampleFile = "" Then
                             exampleFile = fileName(i)
                         End If
                     Next
