@@ -5,6 +5,7 @@ Public Class PosReaderTests
         IO.File.WriteAllText(file, "#DENDRO" & vbLf & String.Join(vbLf, lines) & vbLf)
         Dim reader As New CalcWidthSum.dotPosDendroReader
         Assert.True(reader.pwdRead_dotPos(file, False))
+        IO.File.Delete(file)
         Return reader
     End Function
 
