@@ -19,6 +19,7 @@ Public Class dotPosDendroReader
 
     Dim coords() As coord 'the information in the .pos file gets loaded into this array
     Dim nextFreePoint As Integer
+    Dim zerolineReady As Integer ' #ZERO copies still to be returned by readCoordLineWithZeroExpand
 
     Private Structure coord
         Dim dblPoint As Boolean      ' line from x1,y1 to real x2,y2 used, if set to true
@@ -70,7 +71,7 @@ Public Class dotPosDendroReader
                                ByVal blueChannel As Single, _
                                ByVal lbl As String) As Integer
         ' A Static local in an instance method is kept per instance, so the array is created once
-        ' and survives clearCoordInfo, which only rewinds nextFreePoint.
+        ' and survives clearCoordInfo, which rewinds nextFreePoint.
         Static COORDSArrayInitialized As Boolean
         Dim returnValue As Integer
         Dim lastSV As Integer
@@ -98,6 +99,7 @@ Public Class dotPosDendroReader
         coords(ix).y2 = y2 / mScale
         coords(ix).blueChannel = blueChannel
         coords(ix).lbl = lbl
+        coords(ix).gapInfo = ""
         coords(ix).seasonWoodPoint = isSeasonWoodPoint
         ' One latewood point switches calcWidths to latewood mode for the whole series.
         If isSeasonWoodPoint Then lateWoodAvailable = True
@@ -171,6 +173,7 @@ errHand:
         Dim isSeasonWoodPoint As Boolean
         Dim SeasonWood As Boolean
         cancelled = False
+        dated = False
         '
         Dim x1 As String
         Dim y1 As String
@@ -179,14 +182,14 @@ errHand:
         removedSeasonWoodTagTxt = ""
 
         clearCoordInfo() ' new info in the CoordInfo array follows
-        ' The zero-expansion state is static, so it is reset before each pass over the file.
+        ' The zero-expansion state persists, so it is reset before each pass over the file.
         readCoordLineWithZeroExpand(0, True, "", z_error)
 
         filno = FreeFile()
         lines = 0
         FileOpen(filno, Filename, OpenMode.Input)
         ' This pass only counts lines, #ZERO copies included, and checks the first line.
-        Do While Not (EOF(filno))
+        Do While Not (EOF(filno)) Or zerolineReady > 0
             origDataLine = readCoordLineWithZeroExpand(filno, False, removedSeasonWoodTagTxt, z_error)
             lines = lines + 1
             If lines = 1 Then 'checking first file line a likely CooRecorder 6.0 file type
@@ -216,7 +219,7 @@ errHand:
         dp = -1
         readCoordLineWithZeroExpand(0, True, "", z_error)
         lastCommand = "#TYPE CURVEDATA"
-        Do While Not EOF(filno)
+        Do While Not EOF(filno) Or zerolineReady > 0
             ' coordIx carries the index of the most recently loaded point across lines, so a
             ' following D-prefixed #%gap line attaches its point to that ring; clearing lastCoord
             ' lets lines that load nothing leave coordIx unchanged.
@@ -390,7 +393,6 @@ errHand:
         ' origLine will be set to "" in the case of a zeroLine pair being read
         ' and multiple zeroline copies being returned
 
-        Static zerolineReady As Integer = 0
         Static zeroCommand As String = ""
         Dim x As String
         Dim y As String
@@ -652,6 +654,7 @@ errHand:
 
     Public Sub clearCoordInfo()
         nextFreePoint = 1
+        lateWoodAvailable = False
     End Sub
 
     Public Function pickScale(ByRef ftxt As String, ByRef dScale As Single) As Boolean

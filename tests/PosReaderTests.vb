@@ -1,9 +1,12 @@
 Public Class PosReaderTests
 
     Private Shared Function Read(ParamArray lines() As String) As CalcWidthSum.dotPosDendroReader
+        Return Read(New CalcWidthSum.dotPosDendroReader, lines)
+    End Function
+
+    Private Shared Function Read(reader As CalcWidthSum.dotPosDendroReader, ParamArray lines() As String) As CalcWidthSum.dotPosDendroReader
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, "#DENDRO" & vbLf & String.Join(vbLf, lines) & vbLf)
-        Dim reader As New CalcWidthSum.dotPosDendroReader
         Assert.True(reader.pwdRead_dotPos(file, False))
         IO.File.Delete(file)
         Return reader
@@ -50,12 +53,21 @@ Public Class PosReaderTests
         reader = Read("SCALE 100", "100,0", "250,0 #ZERO2", "400,0")
         AssertWidths(reader, 1.5, 0, 0, 1.5)
         Assert.Equal(2, reader.zeroValues)
+        ' A #ZERO on the file's last line still gives its zero ring.
+        AssertWidths(Read("SCALE 100", "100,0", "250,0 #ZERO"), 1.5, 0)
     End Sub
 
     <Fact>
     Public Sub GapPointsAreTakenOffTheRingTheyFollow()
         ' Ring 1: a gap from 2 to 3. Ring 2: a lone gap point pairs with the next ring's start.
-        AssertWidths(Read("SCALE 100", "100,0", "D200,0 #%gap", "D300,0 #%gap", "500,0", "D600,0 #%gap", "800,0"), 3.0, 1.0)
+        Dim reader = Read("SCALE 100", "100,0", "D200,0 #%gap", "D300,0 #%gap", "500,0", "D600,0 #%gap", "800,0")
+        AssertWidths(reader, 3.0, 1.0)
+        ' The same reader reads a next file without the first files' gaps, latewood or date.
+        Read(reader, "#C DATED 1999", "SCALE 100", "100,0", "D200,0 #W#", "300,0")
+        reader = Read(reader, "SCALE 100", "100,0", "500,0", "800,0")
+        AssertWidths(reader, 4.0, 3.0)
+        Assert.False(reader.lateWoodAvailable)
+        Assert.False(reader.dated)
     End Sub
 
     <Fact>
