@@ -216,7 +216,7 @@ L0:     frontFill = txt
     End Function
 
     Public Function anIntNumber(ByVal t As String) As Boolean
-        If isDigit(t) Then Return True
+        If isDigits(t) Then Return True
         If Len(t) > 1 Then
             Return charAt(t, 1) = "-"c And isDigits(Mid(t, 2))
         End If
@@ -544,7 +544,7 @@ L0:     ThresholdRidler = Nothing : Exit Function
         Next c
 
         ' The last points take the mean of the final window.
-        For c = lng - extra + 2 To lng
+        For c = lng - extra + 1 To lng
             ladder(c) = ladderSum
         Next c
 
@@ -696,8 +696,8 @@ L0: Return False
             Dim bPosR As Integer = BposL + 3
             Dim byPass = scanto(txt, bPosR, "#"c)
             If aNumber(byPass) Then
-                ' CSng parses with the current culture.
-                blueChannel = CSng(byPass)
+                ' aNumber tests only the first character; CValSng reads the rest without throwing.
+                blueChannel = CValSng(byPass)
                 Dim front As String = ""
                 If BposL > 1 Then front = Mid(txt, 1, BposL - 1)
                 Dim back As String = Mid(txt, bPosR + 1)
