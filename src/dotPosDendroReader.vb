@@ -114,69 +114,30 @@ errHand:
     Public Function pwdRead_dotPos(ByVal Filename As String, ByRef cancelled As Boolean) As Boolean
         ' Reads a CDendro .pos file into the coords-arrays
         Dim dp As Integer
-        Dim ampl As Single
-        Dim wrd As String
-        Dim hashPos As Integer
         Dim coordTxt As String
         Dim defaultPresent As Boolean
-        Dim isDPlusfile As Boolean
-        Dim isDMinusFile As Boolean
-        Dim needNewSpecimen As Boolean
-        Dim isDatingPosFile As Boolean
         Dim filno As Integer
         Dim lastCommand As String
         Dim coordIx As Integer
         Dim lineCount As Integer
         Dim hashParts(9) As String  'max 10 hash-tagged fields in one row
-        Dim hashPartLength As Single
-        Dim ampl2 As Single
         Dim zoomScale As Single
         Dim yearfound As Integer
         On Error GoTo errHand
         Dim lines As Integer
-        Dim onTestLine As Boolean
-        Dim hashloc As Integer
-        Dim colors() As String
-        Dim xName As String
-        Dim readRing As String
         Dim i As Integer
-        Dim msgtxt As String
-        Dim slen As Integer
         Dim lastCoord As Integer
-        Dim errNo As Integer
-        Dim gPoints As Integer
-        Dim gapEndCoordIx As Integer
-        Dim gapBeginCoordIx As Integer
-        Dim beginGap As String
-        Dim endGap As String
-        Dim gapIndent As String
-        Dim gapFillBlock As String
-        Dim gapEndX As Single
-        Dim gapEndY As Single
-        Dim gapBeginX As Single
-        Dim gapBeginY As Single
-        Dim gapDeltaX As Single
-        Dim gapDeltaY As Single
-        Dim gapDistance As Single
-        Dim lastReadGapInfoCoordTx As String
         Dim removedGapTagTxt As String
         Dim z_readRing As Boolean
         Dim z_error As Boolean
         Dim origDataLine As String
-        Dim reading As Boolean
         Dim valuePresent As Boolean
-        Dim gapSW_x1 As Single
-        Dim gapSW_x2 As Single
-        Dim gapSW_y1 As Single
-        Dim gapSW_y2 As Single
         Dim removedSeasonWoodTagTxt As String
-        Dim isSeasonWoodPoint As Boolean
         Dim SeasonWood As Boolean
         cancelled = False
         dated = False
         '
         Dim x1 As String
-        Dim y1 As String
         Dim xSeasonWood As Boolean   ' SeasonWoodStuff
         Dim dummyAmpl As Single
         removedSeasonWoodTagTxt = ""
@@ -395,11 +356,7 @@ errHand:
 
         Static zeroCommand As String = ""
         Dim x As String
-        Dim y As String
         Dim instring As String
-        Dim wordEnd As Integer
-        Dim firstWordEnd As Integer
-        Dim nextWordEnd As Integer
         Dim firstWord As String
         Dim nextWord As String
         Dim zeroTag As String
@@ -491,7 +448,6 @@ errHand:
 
     Public Function calcWidths() As Boolean
         'calculates the ampltude in all series of the coords-arrays
-        Dim i As Integer        ' circulating the Rwidth-array
         Dim Cline As Integer
         Dim ccLine As Integer
         Dim refLine As Integer
@@ -501,10 +457,6 @@ errHand:
         Dim deltaY As Single
         Dim sumHalfX As Single
         Dim sumHalfY As Single
-        Dim sumHalfX2 As Single
-        Dim sumHalfY2 As Single
-        Dim deltaX2 As Single
-        Dim deltaY2 As Single
         Dim rWidthGap As Single
         Dim rWidthI As Single
         Dim rWidthEarW As Single
@@ -661,7 +613,6 @@ errHand:
         ' checks if the ftxt contains a scale calibration
         Dim txtlen As Integer
         Dim i As Integer
-        Dim k As Integer
         ' this routine expects the string to start with a scale
         ' factor indication and possibly a decimal point and decimals with a
         ' dot as decimal point
@@ -775,11 +726,6 @@ errHand:
         Dim ix As Integer
         ix = InStr(leftover, "#W#")
         If ix > 0 Then
-            Dim ledtover As String
-            ledtover = ""
-            If ix > 1 Then
-                ledtover = Mid(leftover, 1, ix - 1)
-            End If
             ' leftover keeps only the text after #W#; text before the tag is discarded.
             leftover = Mid(leftover, ix + 3)
             Return True
@@ -832,9 +778,7 @@ dangerZone:
         ' later use when calculating distances across the rings
         Dim dblPoint As Boolean       ' line from x1,y1 to real x2,y2 used
         Dim XS As String
-        Dim YS As String
         Dim ix As Integer
-        Dim X1 As String          ' first X read
         Dim Y1 As String
         Dim X2 As String
         Dim y2 As String

@@ -204,7 +204,6 @@ getFileNames_Error:
         Return charAt
     End Function
     Public Function getSumOfWidths(ByVal fileName As String) As Double
-        Dim fileString As String
         Dim posReader As dotPosDendroReader
         Dim sum As Double
         sum = 0.0
@@ -217,7 +216,6 @@ getFileNames_Error:
             Exit Function
         End If
         On Error GoTo readError_Handler
-        fileString = ""
         With posReader
             Dim i As Integer
             For i = 1 To .rings

@@ -132,7 +132,7 @@ L0:
         'and then searches from latest character char to last in t for character in stem
         ' and returns no-spaces between p and first occurence of c  from last to front
         'puts rPos at first char c  from last side
-        Dim count, j, p, posLast As Integer
+        Dim j, p, posLast As Integer
         scantoLastOf = ""
 
         On Error GoTo L0
@@ -720,8 +720,6 @@ L0: Return False
 
         Dim BposL As Integer = InStr(leftover, "#W#")
         If BposL > 0 Then
-            Dim front As String = ""
-            If BposL > 1 Then front = Mid(leftover, 1, BposL - 1)
             leftover = Mid(leftover, BposL + 3)
             Return True
         End If
