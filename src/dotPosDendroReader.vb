@@ -234,7 +234,7 @@ errHand:
                     '#ENDDENDRO
                     ' this is a command line
                     i = 1
-                    hashParts(1) = (UCase(getword(origDataLine, i)))
+                    hashParts(1) = UCase(getword(origDataLine, i))
                     If hashParts(1) = "#DENDRO" Then
                         valuePresent = False
                     ElseIf hashParts(1) = "#SEASONWOOD" Then
@@ -439,7 +439,7 @@ errHand:
             ' The copy holds the line's second point, or its only point, so it lies exactly where
             ' that line's ring starts and gives a zero distance in calcWidths. "#ZERO2" yields the
             ' original line plus two copies.
-            zeroCommand = IIf(nextWord = "", firstWord, nextWord).ToString
+            zeroCommand = If(nextWord = "", firstWord, nextWord)
             readCoordLineWithZeroExpand = x & zeroTag
             Exit Function
         End If
@@ -836,7 +836,7 @@ dangerZone:
             lbl)
         Exit Function
 errHand:
-        MsgBox(("Bad data: " & wrd1 & " " & wrd2))
+        MsgBox("Bad data: " & wrd1 & " " & wrd2)
         Exit Function
     End Function
 

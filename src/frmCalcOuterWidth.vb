@@ -39,9 +39,7 @@ Public Class frmCalcOuterWidth
         cmdDialog.OverwritePrompt = True
         ' Determine whether the user selected a file from the save dialog box.
         If cmdDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-            Dim filename As String
-            filename = cmdDialog.FileName()
-            getOutputFilename = filename
+            getOutputFilename = cmdDialog.FileName()
         Else
             getOutputFilename = ""
         End If
@@ -156,17 +154,15 @@ getFileNames_Error:
     Public Function removePath(ByVal fullFilename As String, ByRef path As String) As String
         ' Finds the last folder separator ("\" on Windows, "/" under Mono) and stores all characters
         ' up to it in path. All after it is returned as filename.
-        Dim fullFilenam As String
         Dim pos As Integer
-        fullFilenam = fullFilename
-        pos = Len(fullFilenam)
-        If scanback(fullFilenam, pos, IO.Path.DirectorySeparatorChar) Then
+        pos = Len(fullFilename)
+        If scanback(fullFilename, pos, IO.Path.DirectorySeparatorChar) Then
             ' For "C:\d\x.pos" the last "\" is at position 5, so the result is "x.pos" and path is
             ' "C:\d\" with its trailing backslash.
-            removePath = Mid(fullFilenam, pos + 1)
-            path = Mid(fullFilenam, 1, pos)
+            removePath = Mid(fullFilename, pos + 1)
+            path = Mid(fullFilename, 1, pos)
         Else
-            removePath = fullFilenam
+            removePath = fullFilename
             path = ""
         End If
         Return removePath

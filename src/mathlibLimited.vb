@@ -307,15 +307,13 @@ L1:
         ' return the path
 
         Dim pos As Integer
-        Dim s As String
 
-        s = fullFilename
-            pos = Len(s)
-            If scanback(s, pos, "\"c) Then
-                removePath = Mid(s, pos + 1)
-                path = Mid(s, 1, pos)
-            Else : removePath = s : path = ""
-            End If
+        pos = Len(fullFilename)
+        If scanback(fullFilename, pos, "\"c) Then
+            removePath = Mid(fullFilename, pos + 1)
+            path = Mid(fullFilename, 1, pos)
+        Else : removePath = fullFilename : path = ""
+        End If
     End Function
 
     ''' <summary>
@@ -368,7 +366,7 @@ L1:
             ' separator is appended.
             If count = 0 Or ch = "-"c Then
                 ch = charAt(CStr(Math.Round(1.2, 1)), 2) ' which is "."
-                rounded &= CStr(ch)
+                rounded &= ch
                 count = Len(rounded)
             End If
 
@@ -440,7 +438,7 @@ L0: Return 0
         arsum = 0
         For l = 0 To lng - 1
             L2 = l + startIx
-            histo(CInt(arr(L2))) = histo(CInt(arr(L2))) + 1 'Histogram  bin
+            histo(arr(L2)) = histo(arr(L2)) + 1 'Histogram  bin
             arsum = arsum + arr(L2)
         Next l
 
@@ -645,11 +643,11 @@ L0: Return False
         Dim p1Left, p1Right, p2Left, p2Right As Integer
         Dim x1, x2, y1, y2 As Integer
 
-        p1Left = CInt(IIf(p1.X < p2.X, p1.X, p2.X))
-        p1Right = CInt(IIf(p1.X > p2.X, p1.X, p2.X))
+        p1Left = If(p1.X < p2.X, p1.X, p2.X)
+        p1Right = If(p1.X > p2.X, p1.X, p2.X)
 
-        p2Left = CInt(IIf(p1.Y < p2.Y, p1.Y, p2.Y))
-        p2Right = CInt(IIf(p1.Y > p2.Y, p1.Y, p2.Y))
+        p2Left = If(p1.Y < p2.Y, p1.Y, p2.Y)
+        p2Right = If(p1.Y > p2.Y, p1.Y, p2.Y)
         radius2 = (p1.X - p2.X) * (p1.X - p2.X) + (p1.Y - p2.Y) * (p1.Y - p2.Y)
 
         'following limit test actions catches the otherwise missing width =0 situation
@@ -733,13 +731,13 @@ L0: Return False
     Public Function scaleToSize(ByVal p As Point, ByVal lng As Integer) As Point
         'scales the point to the lng from basepoint
 
-        Dim scale As Double = CDbl(lng) / lengthOfVector(p)
+        Dim scale As Double = lng / lengthOfVector(p)
         Return New Point(CInt(p.X * scale), CInt(p.Y * scale))
     End Function
 
     Public Function lengthOfVector(ByVal p As Point) As Integer
         'finds length of vector p
-        Return CInt(Math.Sqrt(CDbl(p.X * p.X + p.Y * p.Y)))
+        Return CInt(Math.Sqrt(p.X * p.X + p.Y * p.Y))
     End Function
 
     ''' <summary>
@@ -791,7 +789,7 @@ L0: Return False
 
         If filename = "" Then Return ""
         Dim p As Integer = filename.Length
-        Dim dotP As Boolean = scanback(filename, p, CChar("."))
+        Dim dotP As Boolean = scanback(filename, p, "."c)
         If dotP AndAlso p > 1 AndAlso filename.Length - p > 0 Then
             Return Mid(filename, p)
         End If
