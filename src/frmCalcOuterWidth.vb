@@ -23,7 +23,7 @@ Public Class frmCalcOuterWidth
                 FileOpen(filenumber, fileoutname, OpenMode.Output)
                 For i = 1 To fileNames
                     sum = getSumOfWidths(filename(i))
-                    PrintLine(filenumber, shortFilename(i) + If(rdTab.Checked, Chr(9), ","c) + CRound(sum, 2))
+                    PrintLine(filenumber, shortFilename(i) + If(rdTab.Checked, vbTab, ","c) + CRound(sum, 2))
                 Next
                 FileClose(filenumber)
                 ' The message is appended, so the reports from earlier runs stay visible.
@@ -135,9 +135,9 @@ getFileNames_Error:
             ' save shortfilenames
             shortFilename(i) = removePath(filename(i), path)
             pos = 1
-            ' Chr(46) is ".", so the name is cut at its first dot. "a.b.pos" gives "a", and a name
+            ' The name is cut at its first dot. "a.b.pos" gives "a", and a name
             ' without a dot is kept whole.
-            shortFilename(i) = scanto(shortFilename(i), pos, Chr(46))
+            shortFilename(i) = scanto(shortFilename(i), pos, "."c)
         Next
     End Sub
     Function scanback(ByVal t As String, ByRef pos As Integer, ByVal c As Char) As Boolean

@@ -16,7 +16,7 @@ Module mathlibLimited
         'and not as 358.26
         Dim atanfidiff1 As Single
         atanfidiff1 = Math.Abs(atan1 - atan2)
-        If atanfidiff1 > pi Then atanfidiff1 = CSng(6.283186 - atanfidiff1)
+        If atanfidiff1 > pi Then atanfidiff1 = CSng(2 * pi - atanfidiff1)
         atanfidiff = atanfidiff1
     End Function
 
