@@ -117,7 +117,7 @@ errHand:
         Dim coordTxt As String
         Dim defaultPresent As Boolean
         Dim filno As Integer
-        Dim lastCommand As String
+        Dim curveDataCommand As String
         Dim coordIx As Integer
         Dim lineCount As Integer
         Dim hashParts(9) As String  'max 10 hash-tagged fields in one row
@@ -127,31 +127,31 @@ errHand:
         Dim lines As Integer
         Dim i As Integer
         Dim lastCoord As Integer
-        Dim removedGapTagTxt As String
+        Dim leftover As String
         Dim z_readRing As Boolean
-        Dim z_error As Boolean
+        Dim isZeroRing As Boolean
         Dim origDataLine As String
         Dim valuePresent As Boolean
-        Dim removedSeasonWoodTagTxt As String
+        Dim origLine As String
         Dim SeasonWood As Boolean
         cancelled = False
         dated = False
         '
         Dim x1 As String
         Dim xSeasonWood As Boolean   ' SeasonWoodStuff
-        Dim dummyAmpl As Single
-        removedSeasonWoodTagTxt = ""
+        Dim blueChannel As Single
+        origLine = ""
 
         clearCoordInfo() ' new info in the CoordInfo array follows
         ' The zero-expansion state persists, so it is reset before each pass over the file.
-        readCoordLineWithZeroExpand(0, True, "", z_error)
+        readCoordLineWithZeroExpand(0, True, "", isZeroRing)
 
         filno = FreeFile()
         lines = 0
         FileOpen(filno, Filename, OpenMode.Input)
         ' This pass only counts lines, #ZERO copies included, and checks the first line.
         Do While Not (EOF(filno)) Or zerolineReady > 0
-            origDataLine = readCoordLineWithZeroExpand(filno, False, removedSeasonWoodTagTxt, z_error)
+            origDataLine = readCoordLineWithZeroExpand(filno, False, origLine, isZeroRing)
             lines = lines + 1
             If lines = 1 Then 'checking first file line a likely CooRecorder 6.0 file type
                 i = 1
@@ -178,8 +178,8 @@ errHand:
         ' Starts at -1 so the first ring-start point gets ring number 0; latewood points keep the
         ' number of the ring before them.
         dp = -1
-        readCoordLineWithZeroExpand(0, True, "", z_error)
-        lastCommand = "#TYPE CURVEDATA"
+        readCoordLineWithZeroExpand(0, True, "", isZeroRing)
+        curveDataCommand = "#TYPE CURVEDATA"
         Do While Not EOF(filno) Or zerolineReady > 0
             ' coordIx carries the index of the most recently loaded point across lines, so a
             ' following D-prefixed #%gap line attaches its point to that ring; clearing lastCoord
@@ -187,7 +187,7 @@ errHand:
             If lastCoord > 0 Then coordIx = lastCoord
             lastCoord = 0
             origDataLine = readCoordLineWithZeroExpand( _
-                          filno, False, removedSeasonWoodTagTxt, z_error)
+                          filno, False, origLine, isZeroRing)
 
             lineCount = lineCount + 1
 
@@ -216,7 +216,7 @@ errHand:
                 End If
 
                 ' Case-insensitive prefix test; a CURVEDATA line aborts the whole read with False.
-                If UCase(Mid(origDataLine, 1, lastCommand.Length)) = lastCommand Then
+                If UCase(Mid(origDataLine, 1, curveDataCommand.Length)) = curveDataCommand Then
                     MsgBox(Filename & " is a Curvdata file and not a CDendro .pos file!")
                     FileClose(filno)
                     Return False
@@ -252,17 +252,17 @@ errHand:
                     ' is this a coordinate line with a possible #gapN# tag in it
                     ' that needs saving or is this just a command that needs
                     ' removing from the coordTxt
-                    dummyAmpl = -1
+                    blueChannel = -1
                     ' When the line has no #B# value, the -1 set above is what gets stored as
                     ' blueChannel.
                     If coordTxt.Length > 1 Then
-                        removedGapTagTxt = ""
-                        If removeBlueValue(coordTxt, dummyAmpl, removedGapTagTxt) Then
-                            coordTxt = removedGapTagTxt
+                        leftover = ""
+                        If removeBlueValue(coordTxt, blueChannel, leftover) Then
+                            coordTxt = leftover
                         End If
-                        If removeSeasonwoodTag(coordTxt, removedGapTagTxt) Then
+                        If removeSeasonwoodTag(coordTxt, leftover) Then
                             xSeasonWood = True
-                            coordTxt = removedGapTagTxt
+                            coordTxt = leftover
                             ' A D-prefixed point marked #W# is loaded as a latewood point instead
                             ' of being skipped as a gap line.
                             If Mid(x1, 1, 1) = "D" Then
@@ -293,7 +293,7 @@ errHand:
 
                         lastCoord = loadCoordLine( _
                                         x1, xSeasonWood, _
-                                        dummyAmpl, coordTxt)
+                                        blueChannel, coordTxt)
                         If lastCoord = 0 Then
                             MsgBox("Could not load line number: " & lineCount & vbCrLf & origDataLine)
                             Exit Do
@@ -320,9 +320,9 @@ loopNextLine:
                 origDatas = origDatas + 1
                 With origData(origDatas)
                     ' Holds the raw file line, or "" for a #ZERO copy.
-                    .origDataTxt = removedSeasonWoodTagTxt
+                    .origDataTxt = origLine
                     .ringNumber = dp
-                    .isZeroRing = z_error
+                    .isZeroRing = isZeroRing
                 End With
             End If
         Loop
@@ -650,7 +650,7 @@ errHand:
         Dim i As Integer
         Dim k As Integer
         Dim firstWord As String
-        Dim seccondWord As String
+        Dim secondWord As String
         Dim thirdWord As String
         On Error GoTo errHand
         Dim sword As String
@@ -658,11 +658,11 @@ errHand:
         txtlen = Len(sword)
         k = 1
         firstWord = UCase(getword(ftxt, k))
-        seccondWord = UCase(getword(ftxt, k))
+        secondWord = UCase(getword(ftxt, k))
         thirdWord = UCase(getword(ftxt, k))
         If UCase(Mid(sword, 1, 5)) = "DATED" Or _
             (firstWord = "#C" And _
-            seccondWord = "DATED" And _
+            secondWord = "DATED" And _
             Len(thirdWord) > 0) Then
             ' look for a number not preceded with letter or digit,
             ' #DATED 999 #B#255*...

@@ -640,23 +640,23 @@ L0: Return False
     Public Function getRectangleForTrialArea(ByVal pictSize As Size, ByVal p1 As Point, ByVal p2 As Point, ByRef radius2 As Integer) As Rectangle
         'returns rectangle for trial areas bewteen points
 
-        Dim p1Left, p1Right, p2Left, p2Right As Integer
+        Dim xMin, xMax, yMin, yMax As Integer
         Dim x1, x2, y1, y2 As Integer
 
-        p1Left = If(p1.X < p2.X, p1.X, p2.X)
-        p1Right = If(p1.X > p2.X, p1.X, p2.X)
+        xMin = If(p1.X < p2.X, p1.X, p2.X)
+        xMax = If(p1.X > p2.X, p1.X, p2.X)
 
-        p2Left = If(p1.Y < p2.Y, p1.Y, p2.Y)
-        p2Right = If(p1.Y > p2.Y, p1.Y, p2.Y)
+        yMin = If(p1.Y < p2.Y, p1.Y, p2.Y)
+        yMax = If(p1.Y > p2.Y, p1.Y, p2.Y)
         radius2 = (p1.X - p2.X) * (p1.X - p2.X) + (p1.Y - p2.Y) * (p1.Y - p2.Y)
 
         'following limit test actions catches the otherwise missing width =0 situation
 
         Dim radius As Integer = CInt(Math.Sqrt(radius2))
-        x1 = Math.Max(p1Right - radius, 0)
-        x2 = Math.Min(p1Left + radius, pictSize.Width - 1)
-        y1 = Math.Max(p2Right - radius, 0)
-        y2 = Math.Min(p2Left + radius, pictSize.Height - 1)
+        x1 = Math.Max(xMax - radius, 0)
+        x2 = Math.Min(xMin + radius, pictSize.Width - 1)
+        y1 = Math.Max(yMax - radius, 0)
+        y2 = Math.Min(yMin + radius, pictSize.Height - 1)
 
         Return New Rectangle(x1, y1, x2 - x1 + 1, y2 - y1 + 1) ' creates a rectangle for trial areas
     End Function
@@ -692,10 +692,10 @@ L0: Return False
         Dim BposL As Integer = InStr(txt, "#B#")
         If BposL > 0 Then
             Dim bPosR As Integer = BposL + 3
-            Dim byPass = scanto(txt, bPosR, "#"c)
-            If aNumber(byPass) Then
+            Dim blueSt = scanto(txt, bPosR, "#"c)
+            If aNumber(blueSt) Then
                 ' aNumber tests only the first character; CValSng reads the rest without throwing.
-                blueChannel = CValSng(byPass)
+                blueChannel = CValSng(blueSt)
                 Dim front As String = ""
                 If BposL > 1 Then front = Mid(txt, 1, BposL - 1)
                 Dim back As String = Mid(txt, bPosR + 1)
